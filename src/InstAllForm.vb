@@ -1340,6 +1340,7 @@ L0:
                 lvItem.SubItems(1).ForeColor = Color.Red
                 btnChangeStores.Enabled = True
             End If
+            If e.NewValue = e.CurrentValue Then KeepCheck(ListView1, e)
             blnInteractive = True
         End If
     End Sub
@@ -1384,8 +1385,21 @@ L0:
                 Next
                 btnChangeMbx.Enabled = True
             End If
+            If e.NewValue = e.CurrentValue Then KeepCheck(ListView2, e)
             blnInteractive = True
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Mono's ListView makes a check even where ItemCheck set NewValue back, so a refused row is put
+    ''' back to its current state once the check has been made.
+    ''' </summary>
+    Private Sub KeepCheck(ByVal LV As System.Windows.Forms.ListView, ByVal e As System.Windows.Forms.ItemCheckEventArgs)
+        BeginInvoke(Sub()
+                        blnInteractive = False
+                        LV.Items(e.Index).Checked = (e.CurrentValue = CheckState.Checked)
+                        blnInteractive = True
+                    End Sub)
     End Sub
 
     Private Sub btnChangeMbx_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnChangeMbx.Click
