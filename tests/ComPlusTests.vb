@@ -67,7 +67,7 @@ Public Class ComPlusTests
             Using app As New Running()
                 Dim f As InstAllForm = app.Form
                 Assert.True(app.UI(Function() f.RadioButtonSystemAccount.Checked))
-                Assert.Equal({True, False}, app.UI(Function() (From item As ListViewItem In f.ListView1.Items Select item.Checked).ToArray()))
+                Assert.Equal({True, False}, app.Checks(f.ListView1))
                 Assert.Equal("Checked: 1", app.UI(Function() f.lblCheckedMbx.Text))
                 app.Toggle(f.ListView1, 1)
                 app.Click(f.btnChangeStores)

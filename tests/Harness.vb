@@ -169,6 +169,10 @@ Friend Class Running
                               Select String.Join("|", From s As ListViewItem.ListViewSubItem In item.SubItems Select s.Text)).ToArray())
     End Function
 
+    Public Function Checks(ByVal lv As ListView) As Boolean()
+        Return UI(Function() (From item As ListViewItem In lv.Items Select item.Checked).ToArray())
+    End Function
+
     Public Function Ended() As Boolean
         Return mThread.Join(TimeSpan.FromSeconds(15))
     End Function

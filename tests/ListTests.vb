@@ -1,10 +1,6 @@
 Imports System.Reflection
 
 Public Class ListTests
-    Private Shared Function Checks(ByVal app As Running, ByVal lv As ListView) As Boolean()
-        Return app.UI(Function() (From item As ListViewItem In lv.Items Select item.Checked).ToArray())
-    End Function
-
     <Fact>
     Public Sub CheckAllAndUncheckAll_ToggleEveryEligibleRowAndRecount()
         Using data As New Sandbox()
@@ -15,19 +11,19 @@ Public Class ListTests
                 Dim f As InstAllForm = app.Form
                 Assert.Equal("Uncheck All", app.UI(Function() f.btnUncheckStores.Text))
                 app.Click(f.btnUncheckStores)
-                Assert.Equal({False, False}, Checks(app, f.ListView1))
+                Assert.Equal({False, False}, app.Checks(f.ListView1))
                 Assert.Equal("Check All", app.UI(Function() f.btnUncheckStores.Text))
                 app.Click(f.btnUncheckStores)
-                Assert.Equal({True, True}, Checks(app, f.ListView1))
+                Assert.Equal({True, True}, app.Checks(f.ListView1))
                 Assert.Equal("Marked to change: 2", app.UI(Function() f.lblMarkedToChangeStores.Text))
                 Assert.True(app.UI(Function() f.ListView1.Items(1).ForeColor = Color.Red AndAlso f.btnChangeStores.Enabled))
 
                 app.Click(f.btnUncheckMbx)
-                Assert.Equal({False, False, False, False, False, False}, Checks(app, f.ListView2))
+                Assert.Equal({False, False, False, False, False, False}, app.Checks(f.ListView2))
                 Assert.Equal("Check All", app.UI(Function() f.btnUncheckMbx.Text))
                 app.Click(f.btnUncheckMbx)
                 ' Plain rows and rows that can't be enabled are left alone.
-                Assert.Equal({False, True, False, True, False, False}, Checks(app, f.ListView2))
+                Assert.Equal({False, True, False, True, False, False}, app.Checks(f.ListView2))
                 Assert.Equal("Marked to change: 2", app.UI(Function() f.lblMarkedToChangeMbx.Text))
                 Assert.Equal("Uncheck All", app.UI(Function() f.btnUncheckMbx.Text))
             End Using

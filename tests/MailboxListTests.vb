@@ -18,7 +18,7 @@ Public Class MailboxListTests
                               "Test Emil|Can't enable|testemil@example.local|testemil|No HomeMDB|SRV1 /  / ",
                               "Test Gina|Can't enable|gina@example.local|gina||" & store1}, app.Rows(f.ListView2))
                 Assert.Equal({False, True, True, True, True, False}, app.UI(Function() (From item As ListViewItem In f.ListView2.Items Select item.Font.Bold).ToArray()))
-                Assert.Equal({True, True, False, False, False, False}, app.UI(Function() (From item As ListViewItem In f.ListView2.Items Select item.Checked).ToArray()))
+                Assert.Equal({True, True, False, False, False, False}, app.Checks(f.ListView2))
                 Assert.Equal("Checked: 2|Unchecked: 4|Enabled: 1|Disabled: 5",
                              app.UI(Function() String.Join("|", f.lblCheckedMbx.Text, f.lblUncheckedMbx.Text, f.lblEnabledMbx.Text, f.lblDisabledMbx.Text)))
             End Using

@@ -12,7 +12,7 @@ Public Class StoreListTests
             Using app As New Running()
                 Dim f As InstAllForm = app.Form
                 Assert.Equal({Store1 & "|" & Sandbox.SystemMailbox(1), Store2 & "|" & Sandbox.SystemMailbox(2)}, app.Rows(f.ListView1))
-                Assert.Equal({True, False}, app.UI(Function() (From item As ListViewItem In f.ListView1.Items Select item.Checked).ToArray()))
+                Assert.Equal({True, False}, app.Checks(f.ListView1))
                 Assert.Equal("Checked: 1", app.UI(Function() f.lblCheckedStores.Text))
                 Assert.Equal("Unchecked: 1", app.UI(Function() f.lblUncheckedStores.Text))
                 data.Register(2)
@@ -77,7 +77,7 @@ Public Class StoreListTests
                 app.Click(f.btnChangeStores)
                 Assert.False(File.Exists(data.RegItem(1)))
                 Assert.Equal("300", data.Priority(2))
-                Assert.Equal({False, True}, app.UI(Function() (From item As ListViewItem In f.ListView1.Items Select item.Checked).ToArray()))
+                Assert.Equal({False, True}, app.Checks(f.ListView1))
                 ' A registration already gone is no error.
                 File.Delete(data.RegItem(2))
                 app.Toggle(f.ListView1, 1)
