@@ -1,5 +1,3 @@
-Imports System.IO
-Imports System.Reflection
 
 Public Class SettingsTests
     <Fact>

@@ -1,4 +1,3 @@
-Imports System.IO
 
 Public Class StoreListTests
     Private Const Store1 As String = "SRV1 / FIRST STORAGE GROUP / MAILBOX STORE (SRV1)"

@@ -2,7 +2,6 @@
 ' program uses: "ExOLEDB.DataSource", the mail store kept as folders and property files below
 ' EXCHANGE_STORE (Store.vb), and "adsDSOobject", the directory read from the LDIF file named by
 ' ADS_DIRECTORY (Query.vb). Errors are COMExceptions whose HRESULT the callers read as Err.Number.
-Imports System.Runtime.InteropServices
 
 Public Enum ConnectModeEnum
     adModeUnknown = 0

@@ -3,9 +3,6 @@
 ' apart by blank lines, "attribute: value" lines, an attribute may repeat), whatever root FROM
 ' names; "ExOLEDB.DataSource" searches the items of the one store folder that FROM's
 ' "shallow traversal of" scope names. One WHERE evaluator serves both.
-Imports System.IO
-Imports System.Runtime.InteropServices
-Imports System.Text.RegularExpressions
 
 Friend Module Query
     Private Const E_FAIL As Integer = &H80004005

@@ -2,8 +2,6 @@
 ' host left out, is a path below the folder named by EXCHANGE_STORE; a mailbox named by its e-mail
 ' address is kept under the part before '@'. Folders are folders; an item is a file of properties,
 ' one "name<TAB>value" a line, and a folder keeps its own properties in the file .properties.
-Imports System.IO
-Imports System.Runtime.InteropServices
 
 Friend Module Store
     Friend Const ObjectNotFound As Integer = &H80040E19

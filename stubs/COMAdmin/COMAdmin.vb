@@ -2,9 +2,6 @@
 ' named by COMPLUS_CATALOG: one element a collection ("Applications", "Components"), one child
 ' element an object, its properties as attributes and its key in the property ID. Collection
 ' changes count from SaveChanges; the catalog's own calls write at once.
-Imports System.IO
-Imports System.Reflection
-Imports System.Runtime.InteropServices
 
 Public Class COMAdminCatalog
     Private Const E_OBJECT_DOES_NOT_EXIST As Integer = &H80110809
