@@ -125,7 +125,12 @@ Friend Class Running
     Public Shared Function WaitFor(Of T)(ByVal f As Func(Of T), Optional ByVal seconds As Integer = 30) As T
         Dim until As Date = Now.AddSeconds(seconds)
         Do
-            Dim result As T = f()
+            Dim result As T = Nothing
+            Try
+                result = f()
+            Catch ex As InvalidOperationException
+                ' The open forms were changing on the program's thread; look again.
+            End Try
             If result IsNot Nothing AndAlso Not result.Equals(False) Then Return result
             If Now > until Then Throw New TimeoutException("Waited in vain.")
             Thread.Sleep(50)
