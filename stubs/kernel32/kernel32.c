@@ -117,7 +117,7 @@ long long WritePrivateProfileStringA(const char *section, const char *key, const
             end = count;
         }
         if (at < 0) {                             /* a new key at the section's end */
-            while (end > start + 1 && trim(lines[end - 1])[0] == 0) end--;
+            while (end > start + 1 && lines[end - 1][strspn(lines[end - 1], " \t")] == 0) end--;
             memmove(lines[end + 1], lines[end], (size_t)(count - end) * MAX_LINE);
             count++;
             at = end;
