@@ -234,7 +234,7 @@ Partial Class InstAllForm
         Me.lblDisabledMbx.BackColor = System.Drawing.SystemColors.Control
         Me.lblDisabledMbx.Location = New System.Drawing.Point(231, 153)
         Me.lblDisabledMbx.Name = "lblDisabledMbx"
-        Me.lblDisabledMbx.Size = New System.Drawing.Size(120, 10)
+        Me.lblDisabledMbx.Size = New System.Drawing.Size(120, 13)
         Me.lblDisabledMbx.TabIndex = 95
         Me.lblDisabledMbx.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
@@ -243,7 +243,7 @@ Partial Class InstAllForm
         Me.lblEnabledMbx.BackColor = System.Drawing.SystemColors.Control
         Me.lblEnabledMbx.Location = New System.Drawing.Point(105, 153)
         Me.lblEnabledMbx.Name = "lblEnabledMbx"
-        Me.lblEnabledMbx.Size = New System.Drawing.Size(120, 10)
+        Me.lblEnabledMbx.Size = New System.Drawing.Size(120, 13)
         Me.lblEnabledMbx.TabIndex = 94
         Me.lblEnabledMbx.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
@@ -252,7 +252,7 @@ Partial Class InstAllForm
         Me.lblCheckedMbx.BackColor = System.Drawing.SystemColors.Control
         Me.lblCheckedMbx.Location = New System.Drawing.Point(105, 140)
         Me.lblCheckedMbx.Name = "lblCheckedMbx"
-        Me.lblCheckedMbx.Size = New System.Drawing.Size(120, 10)
+        Me.lblCheckedMbx.Size = New System.Drawing.Size(120, 13)
         Me.lblCheckedMbx.TabIndex = 93
         Me.lblCheckedMbx.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
@@ -261,7 +261,7 @@ Partial Class InstAllForm
         Me.lblUncheckedMbx.BackColor = System.Drawing.SystemColors.Control
         Me.lblUncheckedMbx.Location = New System.Drawing.Point(231, 140)
         Me.lblUncheckedMbx.Name = "lblUncheckedMbx"
-        Me.lblUncheckedMbx.Size = New System.Drawing.Size(120, 10)
+        Me.lblUncheckedMbx.Size = New System.Drawing.Size(120, 13)
         Me.lblUncheckedMbx.TabIndex = 92
         Me.lblUncheckedMbx.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
