@@ -23,7 +23,7 @@ Friend Module Query
             entries = ReadLdif(Environment.GetEnvironmentVariable("ADS_DIRECTORY"))
         End If
         If m.Groups("where").Success Then
-            Dim where As String = m.Groups("where").Value
+            Dim where As List(Of String) = (From t As Match In Tokens.Matches(m.Groups("where").Value) Select t.Value).ToList()
             entries = entries.Where(Function(entry) New Condition(where, entry).Matches())
         End If
         If m.Groups("order").Success Then
@@ -66,14 +66,12 @@ Friend Module Query
     ''' on any of its values.
     ''' </summary>
     Private Class Condition
-        Private ReadOnly mTokens As New List(Of String)
+        Private ReadOnly mTokens As List(Of String)
         Private ReadOnly mEntry As Dictionary(Of String, List(Of String))
         Private mPos As Integer
 
-        Public Sub New(ByVal where As String, ByVal entry As Dictionary(Of String, List(Of String)))
-            For Each t As Match In Tokens.Matches(where)
-                mTokens.Add(t.Value)
-            Next
+        Public Sub New(ByVal where As List(Of String), ByVal entry As Dictionary(Of String, List(Of String)))
+            mTokens = where
             mEntry = entry
         End Sub
 
