@@ -555,6 +555,7 @@ L0:
         ByVal Criteria As String, ByVal Priority As String, Optional ByVal ShowErrors As Boolean = True) As String
         Dim cn As New ADODB.Connection
         Dim rootRecord As New ADODB.Record
+        Dim nTrans As Integer
 
         Err.Clear()
         On Error GoTo L0
@@ -576,7 +577,7 @@ L0:
             Else
                 CreateRegistrationItem = CreateRegistrationItem & "/" & SubFolderName
             End If
-            cn.BeginTrans()
+            nTrans = cn.BeginTrans()
             ' adCreateOverwrite replaces an existing registration. Registering again therefore
             ' updates the method, scope, criteria and priority instead of failing.
             rootRecord.Open(CreateRegistrationItem & "/" & itemName, cn, ADODB.ConnectModeEnum.adModeReadWrite, _
@@ -600,6 +601,9 @@ L0:
 
 L0:
         rootRecord = Nothing
+        ' An error inside the transaction rolls it back before the connection closes.
+        If Err.Number <> 0 And nTrans > 0 Then cn.RollbackTrans()
+        If cn.State <> ADODB.ObjectStateEnum.adStateClosed Then cn.Close()
         cn = Nothing
         If Err.Number <> 0 Then
             CreateRegistrationItem = ""
@@ -649,7 +653,9 @@ L0:
         End If
 
 L0:
+        If rootRecord.State <> ADODB.ObjectStateEnum.adStateClosed Then rootRecord.Close()
         rootRecord = Nothing
+        If cn.State <> ADODB.ObjectStateEnum.adStateClosed Then cn.Close()
         cn = Nothing
         If Err.Number <> 0 Then
             RemoveItem = False

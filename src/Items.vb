@@ -13,6 +13,7 @@ Module Items
 
         Dim rec As New ADODB.Record
         Dim strURL As String
+        Dim nTrans As Integer
         On Error GoTo CleanUp
 
         CreateRegItem = "-1"
@@ -26,8 +27,8 @@ Module Items
         strURL = strURL & "/" & itemName
 
         ' The item is written inside a transaction. An error jumps straight to CleanUp, past
-        ' CommitTrans.
-        objCN.BeginTrans()
+        ' CommitTrans, where the transaction is rolled back.
+        nTrans = objCN.BeginTrans()
         ' adCreateOverwrite replaces any item already at this URL, so calling again re-registers
         ' instead of failing. adCreateNonCollection makes it a plain item, not a folder.
         rec.Open(strURL, objCN, ADODB.ConnectModeEnum.adModeReadWrite, ADODB.RecordCreateOptionsEnum.adCreateOverwrite Or ADODB.RecordCreateOptionsEnum.adCreateNonCollection)
@@ -62,6 +63,10 @@ CleanUp:
         End If
 
         If Not objCN Is Nothing Then
+            If objCN.State <> ADODB.ObjectStateEnum.adStateClosed Then
+                If Err.Number <> 0 And nTrans > 0 Then objCN.RollbackTrans()
+                objCN.Close()
+            End If
             objCN = Nothing
         End If
         If Err.Number = 0 Then
@@ -105,6 +110,9 @@ Error_Handler:
         End If
 
         If Not objCN Is Nothing Then
+            If objCN.State <> ADODB.ObjectStateEnum.adStateClosed Then
+                objCN.Close()
+            End If
             objCN = Nothing
         End If
 

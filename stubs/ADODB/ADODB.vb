@@ -28,7 +28,7 @@ End Enum
 <ProgId("ADODB.Connection")>
 Public Class Connection
     Private mState As Integer
-    ' Work done inside BeginTrans waits here until CommitTrans.
+    ' Work done inside BeginTrans waits here until CommitTrans; RollbackTrans drops it.
     Private mPending As List(Of Action)
 
     Public Property Provider As String = ""
@@ -69,6 +69,10 @@ Public Class Connection
         Dim pending As List(Of Action) = mPending
         mPending = Nothing
         If pending IsNot Nothing Then pending.ForEach(Sub(work) work())
+    End Sub
+
+    Public Sub RollbackTrans()
+        mPending = Nothing
     End Sub
 
     Friend Sub Apply(ByVal work As Action)
