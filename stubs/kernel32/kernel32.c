@@ -3,7 +3,8 @@
  * libkernel32.so beside the exe, where Mono looks for the "kernel32" of a Declare.
  * Sections and keys match without case, '\' in the path is a separator, the file is made
  * on the first write, a null value deletes the key and a null key the section.
- * The setup program's Declares pass VB Long, so sizes and results are 64-bit. */
+ * GetPrivateProfileStringA's size and result are a DWORD, VB Integer; the setup program reads
+ * WritePrivateProfileStringA's result as VB Long, so that one is 64-bit. */
 #include <ctype.h>
 #include <stdio.h>
 #include <stdlib.h>
@@ -73,21 +74,21 @@ static int find(const char *section, const char *key, int *start, int *end) {
     return -1;
 }
 
-long long GetPrivateProfileStringA(const char *section, const char *key, const char *def,
-                                   char *buffer, long long size, const char *file) {
+unsigned int GetPrivateProfileStringA(const char *section, const char *key, const char *def,
+                                      char *buffer, unsigned int size, const char *file) {
     char path[MAX_LINE];
     const char *value = def ? def : "";
     int start, end, at;
-    if (!buffer || size <= 0) return 0;
+    if (!buffer || size == 0) return 0;
     unix_path(file, path, sizeof path);
     load(path);
     at = find(section, key, &start, &end);
     if (at >= 0) value = trim(strchr(lines[at], '=') + 1);
-    long long n = (long long)strlen(value);
+    size_t n = strlen(value);
     if (n > size - 1) n = size - 1;
-    memcpy(buffer, value, (size_t)n);
+    memcpy(buffer, value, n);
     buffer[n] = 0;
-    return n;
+    return (unsigned int)n;
 }
 
 long long WritePrivateProfileStringA(const char *section, const char *key, const char *value,
