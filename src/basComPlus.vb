@@ -140,8 +140,8 @@ HandleErrorExit:
 
         ReDim vaTemp(0)
         vaTemp(0) = objAppObject.Key
-        ' Querying by the new application's Key limits the collection to its own components.
-        objCompCollection = objCatalog.GetCollectionByQuery("Components", vaTemp)
+        ' The Components collection related to the new application's Key holds its own components.
+        objCompCollection = objCollection.GetCollection("Components", vaTemp(0))
         objCompCollection.Populate()
 
         objComObject = objCompCollection.Item(0)

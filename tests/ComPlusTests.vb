@@ -11,9 +11,10 @@ Public Class ComPlusTests
                 Assert.Equal("Status: started", app.UI(Function() f.ToolStripStatuslblIdentity.Text))
                 Assert.True(app.UI(Function() f.ListView1.CheckBoxes AndAlso f.ListView2.CheckBoxes))
                 Assert.Equal(".\localsystem", data.App().Value("ServiceRunAs"))
-                Dim components As COMAdmin.COMAdminCatalogCollection = New COMAdmin.COMAdminCatalogClass().GetCollectionByQuery("Components", New Object() {data.App().Key})
+                Dim components As COMAdmin.COMAdminCatalogCollection = New COMAdmin.COMAdminCatalogClass().GetCollection("Components")
                 components.Populate()
                 Assert.Equal("CentralUniSent.CentralUniSent.CentralUniSentCls", components.Item(0).Value("ProgID"))
+                Assert.Equal(data.App().Key, components.Item(0).Value("ApplicationID"))
             End Using
         End Using
     End Sub

@@ -11,11 +11,6 @@ Public Class COMAdminCatalog
         Return New COMAdminCatalogCollection(bstrCollName, Nothing)
     End Function
 
-    ''' <summary>The objects of the collection whose key, or whose application's key, is in aQuery.</summary>
-    Public Function GetCollectionByQuery(ByVal bstrCollName As String, ByRef aQuery As Object()) As COMAdminCatalogCollection
-        Return New COMAdminCatalogCollection(bstrCollName, aQuery)
-    End Function
-
     ''' <summary>Installs each public class of the DLL that carries a ProgId as a component of the application.</summary>
     Public Sub InstallComponent(ByVal bstrApplIDOrName As String, ByVal bstrDLL As String, ByVal bstrTLB As String, ByVal bstrPSDLL As String)
         Dim doc As XDocument = Catalog.Open()
@@ -75,16 +70,21 @@ End Class
 Public Class COMAdminCatalogCollection
     Private Const E_INVALIDARG As Integer = &H80070057
     Private ReadOnly mName As String
-    Private ReadOnly mQuery As Object()
+    Private ReadOnly mAppKey As String
     Private mItems As New List(Of COMAdminCatalogObject)
 
-    Friend Sub New(ByVal sName As String, ByVal aQuery As Object())
+    Friend Sub New(ByVal sName As String, ByVal sAppKey As String)
         mName = sName
-        mQuery = aQuery
+        mAppKey = sAppKey
     End Sub
 
     Private Function InScope(ByVal e As XElement) As Boolean
-        Return mQuery Is Nothing OrElse mQuery.Contains(e.@ID) OrElse mQuery.Contains(e.@ApplicationID)
+        Return mAppKey Is Nothing OrElse e.@ApplicationID = mAppKey
+    End Function
+
+    ''' <summary>The related collection, such as "Components", of this collection's object whose key is varObjectKey.</summary>
+    Public Function GetCollection(ByVal bstrCollName As String, ByVal varObjectKey As Object) As COMAdminCatalogCollection
+        Return New COMAdminCatalogCollection(bstrCollName, CStr(varObjectKey))
     End Function
 
     Public Sub Populate()
