@@ -221,7 +221,8 @@ Public Class InstAllForm
         End With
         rs = oCmd.Execute()
         ToolStripProgressBar1.Value = 0
-        If Not rs.EOF Then
+        ' A failed search leaves rs Nothing, which Resume Next would carry into a loop without end.
+        If Not rs Is Nothing AndAlso Not rs.EOF Then
             ToolStripProgressBar1.Minimum = 0
             ToolStripProgressBar1.Maximum = rs.RecordCount
 
@@ -236,7 +237,7 @@ Public Class InstAllForm
                 ' length test requires at least one character after "CN="; otherwise the whole
                 ' value is kept.
                 i = InStrRev(HomeServerName, "CN=")
-                If i > 0 And i + 3 < Len(HomeServerName) Then
+                If i > 0 And i + 3 <= Len(HomeServerName) Then
                     HomeServerName = Mid(HomeServerName, i + 3)
                 End If
                 ' Only objects homed on this computer are listed. On a cluster node, objects homed
@@ -697,7 +698,7 @@ L0:
         If Not rs.EOF Then
             User = UCase(rs.Fields("msExchHomeServerName").Value & "")
             i = InStrRev(User, "CN=")
-            If i > 0 And i + 3 < Len(User) Then
+            If i > 0 And i + 3 <= Len(User) Then
                 User = Mid(User, i + 3)
             End If
             ClusterName = User

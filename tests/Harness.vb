@@ -117,6 +117,8 @@ Friend Class Running
 
     Public Sub New()
         mThread.SetApartmentState(ApartmentState.STA)
+        ' A window that stops answering fails its test and doesn't keep the test run from ending.
+        mThread.IsBackground = True
         mThread.Start()
         Form = WaitFor(Function() Application.OpenForms.OfType(Of InstAllForm)().FirstOrDefault())
         WaitFor(Function() Form.IsHandleCreated AndAlso UI(Function() Form.blnNotFirstTime))
@@ -138,7 +140,9 @@ Friend Class Running
     End Function
 
     Public Function UI(Of T)(ByVal f As Func(Of T)) As T
-        Return DirectCast(Form.Invoke(f), T)
+        Dim done As IAsyncResult = Form.BeginInvoke(f)
+        If Not done.AsyncWaitHandle.WaitOne(TimeSpan.FromSeconds(30)) Then Throw New TimeoutException("The window does not answer.")
+        Return DirectCast(Form.EndInvoke(done), T)
     End Function
 
     Public Sub UI(ByVal a As Action)

@@ -37,6 +37,19 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub Start_WhenTheDirectorySearchFails_StillOpensWithEmptyLists()
+        Using data As New Sandbox()
+            File.Delete(Environment.GetEnvironmentVariable("ADS_DIRECTORY"))
+            Using app As New Running()
+                Dim f As InstAllForm = app.Form
+                Assert.Empty(app.Rows(f.ListView1))
+                Assert.Empty(app.Rows(f.ListView2))
+                Assert.True(app.UI(Function() f.ListView1.Enabled AndAlso f.ListView2.Enabled))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub BatchMode_RefreshesAndClosesByItself()
         Using data As New Sandbox()
             data.Install()
