@@ -229,7 +229,7 @@ CleanUp:
 
         Dim vtValue As Object
         Dim field As ADODB.Field
-        Dim Permissions As String = ""
+        Dim sMarkValue As String = ""
         On Error GoTo CleanUp
 
         CheckMarkExists = "-1"
@@ -250,10 +250,10 @@ CleanUp:
             If Not field Is Nothing Then
                 vtValue = field.Value
                 If Not vtValue Is Nothing Then
-                    Permissions = vtValue.ToString()
+                    sMarkValue = vtValue.ToString()
 
 
-                    If StrComp("enabled", Permissions, vbTextCompare) = 0 Then
+                    If StrComp("enabled", sMarkValue, vbTextCompare) = 0 Then
                         CheckMarkExists = "1"
                     End If
                 End If
@@ -300,9 +300,8 @@ CleanUp:
         objCN.Provider = "ExOLEDB.DataSource"
         objCN.Open(strURL)
 
-        Dim sSQL As String = strURL & "/" & SubFolderName & "/" & sName
-        ' Despite its name, sSQL is the item URL, not a query.
-        rec.Open(sSQL, objCN, ADODB.ConnectModeEnum.adModeRead)
+        Dim sItemURL As String = strURL & "/" & SubFolderName & "/" & sName
+        rec.Open(sItemURL, objCN, ADODB.ConnectModeEnum.adModeRead)
 
         CheckRegItemExists = "1"
 
@@ -327,7 +326,7 @@ CleanUp:
                 CheckRegItemExists = "0"
 
             Else
-                CheckRegItemExists = "[" & Now & "] CheckRegItemExists " & sSQL & " - " & "ERROR: " & Err.Number & " " & Err.Description
+                CheckRegItemExists = "[" & Now & "] CheckRegItemExists " & sItemURL & " - " & "ERROR: " & Err.Number & " " & Err.Description
             End If
         End If
 
