@@ -26,7 +26,7 @@ Module basComPlus
 		For i = 0 To objCollection.Count() - 1
 			objAppObject = objCollection.Item(i)
 			If Not objAppObject Is Nothing Then
-                If VB.StrComp(objAppObject.Name, strAppName, 1) = 0 Then
+                If VB.StrComp(objAppObject.Name, strAppName, CompareMethod.Text) = 0 Then
                     CheckComPlusAppExists = True
                     Exit For
                 End If
@@ -70,7 +70,7 @@ HandleErrorExit:
 			If Not objAppObject Is Nothing Then
 				sName = objAppObject.Name
 				objAppObject = Nothing
-                If VB.StrComp(sName, strAppName, 1) = 0 Then
+                If VB.StrComp(sName, strAppName, CompareMethod.Text) = 0 Then
                     objCollection.Remove(i)
                     objCollection.SaveChanges()
                     ' The loop bound was fixed when the loop started and indexes shift after
@@ -102,7 +102,6 @@ HandleErrorExit:
         Dim objAppObject As COMAdmin.COMAdminCatalogObject
         Dim objComObject As COMAdmin.COMAdminCatalogObject
         Dim objCompCollection As COMAdmin.COMAdminCatalogCollection
-        Dim vaTemp() As Object
         Dim sPath As String
         Dim sLogId As String
         Dim sLogDesc As String
@@ -138,10 +137,8 @@ HandleErrorExit:
             sLogDesc = Err.Description
         End If
 
-        ReDim vaTemp(0)
-        vaTemp(0) = objAppObject.Key
         ' The Components collection related to the new application's Key holds its own components.
-        objCompCollection = objCollection.GetCollection("Components", vaTemp(0))
+        objCompCollection = objCollection.GetCollection("Components", objAppObject.Key)
         objCompCollection.Populate()
 
         objComObject = objCompCollection.Item(0)
@@ -195,9 +192,9 @@ HandleErrorExit:
         For i = 0 To objCollection.Count() - 1
 			objAppObject = objCollection.Item(i)
 			If Not objAppObject Is Nothing Then
-                If VB.StrComp(objAppObject.Name, strAppName, 1) = 0 Then
-                    objCatalog.ShutdownApplication((strAppName))
-                    objCatalog.StartApplication((strAppName))
+                If VB.StrComp(objAppObject.Name, strAppName, CompareMethod.Text) = 0 Then
+                    objCatalog.ShutdownApplication(strAppName)
+                    objCatalog.StartApplication(strAppName)
                     Exit For
                 End If
 			End If
