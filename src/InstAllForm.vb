@@ -134,14 +134,13 @@ Public Class InstAllForm
     Sub GetUsersWithMailboxes(Optional ByVal sMode As String = "both")
         Dim oCmd As ADODB.Command
         Dim nCol As Long
-        Dim oItem As ListViewItem = New ListViewItem
-        Dim oSubItem As ListViewItem.ListViewSubItem = New ListViewItem.ListViewSubItem
+        Dim oItem As ListViewItem
 
         On Error Resume Next
 
         Dim UserAccountControl As Integer, i As Integer
-        Dim MailboxIndex As Long = 0, JustCheckedSize As Long = 0, DisabledIndex As Long = 0, EnabledIndex As Long = 0
-        Dim UncheckedMbxIndex As Long = 0, UncheckedStoresIndex As Long = 0
+        Dim CheckedMbxCount As Long = 0, CheckedStoresCount As Long = 0, DisabledMbxCount As Long = 0, EnabledMbxCount As Long = 0
+        Dim UncheckedMbxCount As Long = 0, UncheckedStoresCount As Long = 0
         Dim lvwItemBackColor1 As Color
 
         If sMode = "both" Or sMode = "stores" Then
@@ -150,8 +149,8 @@ Public Class InstAllForm
             ListView1.Enabled = False
             ListView1.Items.Clear()
             ListView1.Refresh()
-            JustCheckedSize = 0
-            UncheckedStoresIndex = 0
+            CheckedStoresCount = 0
+            UncheckedStoresCount = 0
             lblCheckedStores.Text = "Checked: 0"
             lblUncheckedStores.Text = "Unchecked: 0"
             btnChangeStores.Enabled = False
@@ -161,8 +160,8 @@ Public Class InstAllForm
                 ' position 10. "Unchecked: " is eleven, so its number starts at position 12.
                 ' Example: "Checked: 12" gives 12. The label formats written further down must
                 ' stay the same.
-                MailboxIndex = CLng(Mid(lblCheckedMbx.Text, 10))
-                UncheckedMbxIndex = CLng(Mid(lblUncheckedMbx.Text, 12))
+                CheckedMbxCount = CLng(Mid(lblCheckedMbx.Text, 10))
+                UncheckedMbxCount = CLng(Mid(lblUncheckedMbx.Text, 12))
             End If
         End If
         Dim lvwItemBackColor2 As Color
@@ -172,18 +171,18 @@ Public Class InstAllForm
             ListView2.Enabled = False
             ListView2.Items.Clear()
             ListView2.Refresh()
-            MailboxIndex = 0
-            UncheckedMbxIndex = 0
-            EnabledIndex = 0
-            DisabledIndex = 0
+            CheckedMbxCount = 0
+            UncheckedMbxCount = 0
+            EnabledMbxCount = 0
+            DisabledMbxCount = 0
             lblCheckedMbx.Text = "Checked: 0"
             lblUncheckedMbx.Text = "Unchecked: 0"
             lblEnabledMbx.Text = "Enabled: 0"
             lblDisabledMbx.Text = "Disabled: 0"
             btnChangeMbx.Enabled = False
             If sMode <> "both" Then
-                JustCheckedSize = CLng(Mid(lblCheckedStores.Text, 10))
-                UncheckedStoresIndex = CLng(Mid(lblUncheckedStores.Text, 12))
+                CheckedStoresCount = CLng(Mid(lblCheckedStores.Text, 10))
+                UncheckedStoresCount = CLng(Mid(lblUncheckedStores.Text, 12))
             End If
         End If
         ' Checkboxes only appear once the COM+ application is installed.
@@ -193,21 +192,21 @@ Public Class InstAllForm
         Dim rs As ADODB.Recordset
         Dim sImageKey As String, strRes As String, State As String, sStatus As String, sToolTip As String
         Dim HomeServerName As String, DisplayName As String, EmailAddr As String, [Alias] As String
-        Dim StoreName As String, itemName As String, params As String
-        Dim MailboxName As String, strTmp As String
+        Dim HomeMDB As String, StoreName As String, sSQL As String
+        Dim StorageGroupName As String, strTmp As String
         Dim nItem As Integer
         Dim lvItem As ListViewItem
 
         ' Only objects with a mailbox GUID are returned, users and system mailboxes alike, sorted
         ' by cn. The search runs against the global catalog root found at load time.
-        params = "SELECT adspath, cn, displayname, msExchHomeServerName,mailNickName,mail,homeMDB,userAccountControl " & _
+        sSQL = "SELECT adspath, cn, displayname, msExchHomeServerName,mailNickName,mail,homeMDB,userAccountControl " & _
             "FROM '" & strSearchRoot & _
             "' WHERE MsExchMailboxGuid='*' AND (objectclass='user' OR objectclass='msExchSystemMailbox') ORDER BY cn"
 
         oCmd = CreateObject("ADODB.Command")
         With oCmd
             .ActiveConnection = cnn
-            .CommandText = params
+            .CommandText = sSQL
             .Properties("searchscope").Value = ActiveDs.ADS_SCOPEENUM.ADS_SCOPE_SUBTREE
             .Properties("cache results").Value = True
             .Properties("Chase Referrals").Value = ActiveDs.ADS_CHASE_REFERRALS_ENUM.ADS_CHASE_REFERRALS_EXTERNAL _
@@ -254,24 +253,24 @@ Public Class InstAllForm
                     If Not IsDBNull(rs.Fields("mail")) Then EmailAddr = _
                         rs.Fields("mail").Value.ToString()
 
+                    HomeMDB = ""
+                    StorageGroupName = ""
                     StoreName = ""
-                    MailboxName = ""
-                    itemName = ""
                     If Not IsDBNull(rs.Fields("homeMDB")) Then
                         ' homeMDB is the store DN. Its first component is the store and its second
                         ' the storage group. Example: "CN=MAILBOX STORE (SRV1),CN=FIRST STORAGE
-                        ' GROUP,CN=INFORMATIONSTORE,..." gives itemName "MAILBOX STORE (SRV1)" and
-                        ' MailboxName "FIRST STORAGE GROUP". Without a ",CN=" after the first
+                        ' GROUP,CN=INFORMATIONSTORE,..." gives StoreName "MAILBOX STORE (SRV1)" and
+                        ' StorageGroupName "FIRST STORAGE GROUP". Without a ",CN=" after the first
                         ' character, both stay empty.
-                        StoreName = Trim(UCase(rs.Fields("homeMDB").Value.ToString())) ' DN of the mailbox store
-                        i = InStr(1, StoreName, ",CN=", CompareMethod.Text)
+                        HomeMDB = Trim(UCase(rs.Fields("homeMDB").Value.ToString())) ' DN of the mailbox store
+                        i = InStr(1, HomeMDB, ",CN=", CompareMethod.Text)
                         If i > 1 Then
-                            itemName = Trim(Mid(StoreName, 1, i - 1))
-                            If StrComp(Mid(itemName, 1, 3), "CN=", CompareMethod.Text) = 0 Then itemName = Trim(Mid(itemName, 4))
-                            MailboxName = Trim(Mid(StoreName, i + 4))
-                            i = InStr(1, MailboxName, ",", CompareMethod.Text)
+                            StoreName = Trim(Mid(HomeMDB, 1, i - 1))
+                            If StrComp(Mid(StoreName, 1, 3), "CN=", CompareMethod.Text) = 0 Then StoreName = Trim(Mid(StoreName, 4))
+                            StorageGroupName = Trim(Mid(HomeMDB, i + 4))
+                            i = InStr(1, StorageGroupName, ",", CompareMethod.Text)
                             If i > 1 Then
-                                MailboxName = Trim(Mid(MailboxName, 1, i - 1))
+                                StorageGroupName = Trim(Mid(StorageGroupName, 1, i - 1))
                             End If
                         End If
                     End If
@@ -284,7 +283,7 @@ Public Class InstAllForm
                     ' and fill ListView1. Every other object fills ListView2.
                     If StrComp(Mid([Alias], 1, Len(strTmp)), strTmp, CompareMethod.Text) = 0 Then
                         If sMode = "both" Or sMode = "stores" Then
-                            If StoreName <> "" Then
+                            If HomeMDB <> "" Then
                                 If EmailAddr <> "" Then
                                     If btnInstall.Text <> "Install" Then
                                         If objComObject Is Nothing Then
@@ -306,14 +305,14 @@ Public Class InstAllForm
                                 ' Mailbox rows put the same string in subitem 5. The status pass
                                 ' below finds a mailbox's store by exact text match, so both
                                 ' strings must be built the same way.
-                                strTmp = HomeServerName & strDlm & MailboxName & strDlm & itemName
+                                strTmp = HomeServerName & strDlm & StorageGroupName & strDlm & StoreName
                                 oItem = ListView1.Items.Add(strTmp)
                                 If btnInstall.Text <> "Install" Then
                                     oItem.Checked = (strRes = "1")
                                     If oItem.Checked Then
-                                        JustCheckedSize += 1
+                                        CheckedStoresCount += 1
                                     Else
-                                        UncheckedStoresIndex += 1
+                                        UncheckedStoresCount += 1
                                     End If
                                 End If
                                 oItem.SubItems.Add(DisplayName)
@@ -327,7 +326,7 @@ Public Class InstAllForm
                         State = "NONE"
                         If UserAccountControl And &H2 Then
                             State = "Disabled"
-                        ElseIf StoreName = "" Then
+                        ElseIf HomeMDB = "" Then
                             State = "No HomeMDB"
                         Else
                             State = ""
@@ -345,14 +344,14 @@ Public Class InstAllForm
                             End If
                         End If
                         If State <> "NONE" Then
-                            strTmp = HomeServerName & strDlm & MailboxName & strDlm & itemName
+                            strTmp = HomeServerName & strDlm & StorageGroupName & strDlm & StoreName
                             oItem = ListView2.Items.Add(DisplayName)
                             If btnInstall.Text <> "Install" Then
                                 oItem.Checked = (strRes = "1")
                                 If oItem.Checked Then
-                                    MailboxIndex += 1
+                                    CheckedMbxCount += 1
                                 Else
-                                    UncheckedMbxIndex += 1
+                                    UncheckedMbxCount += 1
                                 End If
                             End If
                             ' Subitem order must match the columns: 1 status (set in the second
@@ -389,7 +388,7 @@ Public Class InstAllForm
                 lvItem = ListView2.Items(nItem)
                 sStatus = "Can't enable"
                 sImageKey = "CANTRUN2"
-                DisabledIndex += 1
+                DisabledMbxCount += 1
                 sToolTip = "Cannot enable Sent items moving while COM+ application is not installed."
                 If btnInstall.Text = "Uninstall" Then
                     sToolTip = "Cannot enable Sent items moving while appropriated Mailbox store is unchecked."
@@ -402,8 +401,8 @@ Public Class InstAllForm
                                     sStatus = "Enabled"
                                     sImageKey = "Enabled"
                                     sToolTip = "Sent items moving from this mailbox is enabled. Uncheck to disable."
-                                    DisabledIndex -= 1
-                                    EnabledIndex += 1
+                                    DisabledMbxCount -= 1
+                                    EnabledMbxCount += 1
                                 Else
                                     sStatus = "Disabled"
                                     sImageKey = "Disabled"
@@ -431,8 +430,8 @@ Public Class InstAllForm
         ' "Uncheck All" is offered when anything is checked. Otherwise "Check All" needs the
         ' application installed. For mailboxes it also needs at least one checked store, since
         ' mailboxes under unchecked stores cannot be enabled.
-        If JustCheckedSize > 0 Then
-            lblCheckedStores.Text = "Checked: " & CStr(JustCheckedSize)
+        If CheckedStoresCount > 0 Then
+            lblCheckedStores.Text = "Checked: " & CStr(CheckedStoresCount)
             btnUncheckStores.Text = "Uncheck All"
             btnUncheckStores.Enabled = True
         Else
@@ -440,18 +439,18 @@ Public Class InstAllForm
             btnUncheckStores.Enabled = (btnInstall.Text = "Uninstall")
         End If
 
-        lblUncheckedStores.Text = "Unchecked: " & CStr(UncheckedStoresIndex)
-        If MailboxIndex > 0 Then
-            lblCheckedMbx.Text = "Checked: " & CStr(MailboxIndex)
+        lblUncheckedStores.Text = "Unchecked: " & CStr(UncheckedStoresCount)
+        If CheckedMbxCount > 0 Then
+            lblCheckedMbx.Text = "Checked: " & CStr(CheckedMbxCount)
             btnUncheckMbx.Text = "Uncheck All"
             btnUncheckMbx.Enabled = True
         Else
             btnUncheckMbx.Text = "Check All"
             btnUncheckMbx.Enabled = ((btnInstall.Text = "Uninstall") And (ListView1.CheckedItems.Count > 0))
         End If
-        lblUncheckedMbx.Text = "Unchecked: " & CStr(UncheckedMbxIndex)
-        lblEnabledMbx.Text = "Enabled: " & CStr(EnabledIndex)
-        lblDisabledMbx.Text = "Disabled: " & CStr(DisabledIndex)
+        lblUncheckedMbx.Text = "Unchecked: " & CStr(UncheckedMbxCount)
+        lblEnabledMbx.Text = "Enabled: " & CStr(EnabledMbxCount)
+        lblDisabledMbx.Text = "Disabled: " & CStr(DisabledMbxCount)
 
         rs.Close() : rs = Nothing
         oCmd = Nothing
