@@ -10,7 +10,7 @@ Public Class InstAllForm
     Dim lvwColumnSorter1 As New ListViewColumnSorter
     Dim lvwColumnSorter2 As New ListViewColumnSorter()
     Dim intLastSelectedItemIndex1 As Integer = -1
-    Dim intLastSelectedItemIndex3 As Integer = -1
+    Dim intLastSelectedItemIndex2 As Integer = -1
     Public cnn As New ADODB.Connection
     Public cnn1 As New ADODB.Connection
     Public Const strDlm As String = " / "
@@ -59,10 +59,9 @@ Public Class InstAllForm
     ''' Next lets the form open even where a lookup fails, leaving the affected fields empty. A
     ''' command line starting with "-b" or "/b" selects batch mode.
     ''' </summary>
-    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub InstAllForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim objSysInfo As New ActiveDs.ADSystemInfo
         Dim WinNTSys As New ActiveDs.WinNTSystemInfo
-        Dim ob As New Object, dn As New Object
         Dim domain As DirectoryServices.DirectoryEntry, s As String
         On Error Resume Next
 
@@ -104,7 +103,7 @@ Public Class InstAllForm
         End With
         cnn1.Provider = "ExOLEDB.DataSource"
     End Sub
-    Private Sub Form1_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+    Private Sub InstAllForm_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         ' The flag is set before RestoreSettings and RefreshLists. A reactivation during that
         ' work, such as after a message box, therefore does not start it again. In batch mode the
         ' form closes after this one refresh.
@@ -809,9 +808,9 @@ L0:
         ' The caption decides whether to install or remove. RefreshLists then checks the actual
         ' COM+ state and sets the caption again.
         If btnInstall.Text = "Install" Then
-            AddComPlusApp("CentralUniSent")
+            AddComPlusApp(strAppName)
         Else
-            RemoveComPlusApp("CentralUniSent")
+            RemoveComPlusApp(strAppName)
         End If
         RefreshLists()
         If txtErr.Text <> "" Then
@@ -1006,10 +1005,9 @@ L0:
     ''' state. Shows the error log if anything was written to it.
     ''' </summary>
     Private Sub RefreshLists(Optional ByVal sMode As String = "both")
-        Dim j As Integer
-        Dim sFilter As String
+        Dim sDllFile As String
 
-        Dim nSelectedIndex1 As Integer = -1, nSelectedIndex3 As Integer = -1
+        Dim nSelectedIndex1 As Integer = -1, nSelectedIndex2 As Integer = -1
         On Error Resume Next
         StartAction()
 
@@ -1020,27 +1018,25 @@ L0:
         End If
         If sMode = "both" Or sMode = "stores" Then
             lvwColumnSorter1.Order = SortOrder.Descending
-            j = 0
-            HandleColumnClick(j, lvwColumnSorter1, ListView1)
+            HandleColumnClick(0, lvwColumnSorter1, ListView1)
         End If
         If sMode = "both" Or sMode = "mbx" Then
             lvwColumnSorter2.Order = SortOrder.Descending
-            j = 0
-            HandleColumnClick(j, lvwColumnSorter2, ListView2)
+            HandleColumnClick(0, lvwColumnSorter2, ListView2)
         End If
         ' Selection is restored by row position, not by item, so after a rebuild the same index is
         ' selected.
         If ListView1.SelectedIndices.Count > 0 Then nSelectedIndex1 = ListView1.SelectedIndices(0)
-        If ListView2.SelectedIndices.Count > 0 Then nSelectedIndex3 = ListView2.SelectedIndices(0)
+        If ListView2.SelectedIndices.Count > 0 Then nSelectedIndex2 = ListView2.SelectedIndices(0)
 
         ' This call sets the install caption that the rest of the form treats as the install
         ' state. A missing CentralUniSent.dll in the current directory is only logged.
-        If Not CheckComPlusAppExists("CentralUniSent") Then
+        If Not CheckComPlusAppExists(strAppName) Then
             btnInstall.Text = "Install"
             lblCOMPLUSStatus.ForeColor = Color.Red
             lblCOMPLUSStatus.Text = "NOT INSTALLED"
-            sFilter = Dir(CurDir() & "\" & "CentralUniSent.dll")
-            If sFilter = "" Then
+            sDllFile = Dir(CurDir() & "\" & "CentralUniSent.dll")
+            If sDllFile = "" Then
                 txtErr.Text = "[" & Now & "] " & _
                     "File " & CurDir() & "\" & "CentralUniSent.dll not found. COM+ application cannot be installed." & _
                     vbCrLf & vbCrLf & txtErr.Text
@@ -1063,9 +1059,9 @@ L0:
             ListView1.Items.Item(nSelectedIndex1).Selected = True
             ListView1.Items.Item(nSelectedIndex1).EnsureVisible()
         End If
-        If nSelectedIndex3 > -1 And nSelectedIndex3 < ListView2.Items.Count Then
-            ListView2.Items.Item(nSelectedIndex3).Selected = True
-            ListView2.Items.Item(nSelectedIndex3).EnsureVisible()
+        If nSelectedIndex2 > -1 And nSelectedIndex2 < ListView2.Items.Count Then
+            ListView2.Items.Item(nSelectedIndex2).Selected = True
+            ListView2.Items.Item(nSelectedIndex2).EnsureVisible()
         End If
         If txtErr.Text <> "" Then
             txtErr.Visible = True
@@ -1316,7 +1312,7 @@ L0:
     End Sub
 
     Private Sub ListView1_ItemCheck(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles ListView1.ItemCheck
-        Dim j As Integer, iLabel As Long, lvItem As Object, lvBackColor As System.Drawing.Color
+        Dim j As Integer, iLabel As Long, lvItem As Object, lvForeColor As System.Drawing.Color
 
         ' blnInteractive is False while lists are built and while CheckAll runs, so programmatic
         ' check changes skip this handler. Clearing it here also stops the handler from reacting
@@ -1329,12 +1325,12 @@ L0:
                 MsgBox("You cannot check it while COM+ application is not installed.", MsgBoxStyle.Exclamation)
             Else
                 lvItem.Selected = True
-                lvBackColor = CType(lvItem.ForeColor, System.Drawing.Color)
+                lvForeColor = lvItem.ForeColor
                 ' The counter grows only the first time a row turns red, so toggling the same row
                 ' repeatedly still counts once. Example: "Marked to change: 2" has ": " at
                 ' position 17. Mid from position 19 gives "2", and the label becomes "Marked to
                 ' change: 3".
-                If lvBackColor <> Color.Red Then
+                If lvForeColor <> Color.Red Then
                     j = InStr(lblMarkedToChangeStores.Text, ": ")
                     iLabel = CLng(Mid(lblMarkedToChangeStores.Text, j + 2))
                     iLabel += 1
