@@ -25,10 +25,10 @@ Partial Class InstAllForm
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(InstAllForm))
         Me.StatusStrip1 = New System.Windows.Forms.StatusStrip()
-        Me.ToolStripStatuslblPassword = New System.Windows.Forms.ToolStripStatusLabel()
+        Me.ToolStripStatuslblWebSite = New System.Windows.Forms.ToolStripStatusLabel()
         Me.ToolStripStatusLabel1 = New System.Windows.Forms.ToolStripStatusLabel()
         Me.ToolStripProgressBar1 = New System.Windows.Forms.ToolStripProgressBar()
-        Me.ToolStripStatuslblIdentity = New System.Windows.Forms.ToolStripStatusLabel()
+        Me.ToolStripStatuslblStatus = New System.Windows.Forms.ToolStripStatusLabel()
         Me.ToolStripStatusLabel4 = New System.Windows.Forms.ToolStripStatusLabel()
         Me.txtErr = New System.Windows.Forms.TextBox()
         Me.btnChangeMbx = New System.Windows.Forms.Button()
@@ -85,7 +85,7 @@ Partial Class InstAllForm
         '
         'StatusStrip1
         '
-        Me.StatusStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatuslblPassword, Me.ToolStripStatusLabel1, Me.ToolStripProgressBar1, Me.ToolStripStatuslblIdentity, Me.ToolStripStatusLabel4})
+        Me.StatusStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatuslblWebSite, Me.ToolStripStatusLabel1, Me.ToolStripProgressBar1, Me.ToolStripStatuslblStatus, Me.ToolStripStatusLabel4})
         Me.StatusStrip1.Location = New System.Drawing.Point(0, 638)
         Me.StatusStrip1.Name = "StatusStrip1"
         Me.StatusStrip1.RightToLeft = System.Windows.Forms.RightToLeft.Yes
@@ -94,13 +94,13 @@ Partial Class InstAllForm
         Me.StatusStrip1.TabIndex = 0
         Me.StatusStrip1.Text = "StatusStrip1"
         '
-        'ToolStripStatuslblPassword
+        'ToolStripStatuslblWebSite
         '
-        Me.ToolStripStatuslblPassword.IsLink = True
-        Me.ToolStripStatuslblPassword.Name = "ToolStripStatuslblPassword"
-        Me.ToolStripStatuslblPassword.Size = New System.Drawing.Size(91, 17)
-        Me.ToolStripStatuslblPassword.Tag = "http://www.garnovo.com"
-        Me.ToolStripStatuslblPassword.Text = "www.garnovo.com"
+        Me.ToolStripStatuslblWebSite.IsLink = True
+        Me.ToolStripStatuslblWebSite.Name = "ToolStripStatuslblWebSite"
+        Me.ToolStripStatuslblWebSite.Size = New System.Drawing.Size(91, 17)
+        Me.ToolStripStatuslblWebSite.Tag = "http://www.garnovo.com"
+        Me.ToolStripStatuslblWebSite.Text = "www.garnovo.com"
         '
         'ToolStripStatusLabel1
         '
@@ -116,16 +116,16 @@ Partial Class InstAllForm
         Me.ToolStripProgressBar1.Overflow = System.Windows.Forms.ToolStripItemOverflow.Never
         Me.ToolStripProgressBar1.Size = New System.Drawing.Size(150, 16)
         '
-        'ToolStripStatuslblIdentity
+        'ToolStripStatuslblStatus
         '
-        Me.ToolStripStatuslblIdentity.AutoSize = False
-        Me.ToolStripStatuslblIdentity.BackgroundImageLayout = System.Windows.Forms.ImageLayout.None
-        Me.ToolStripStatuslblIdentity.Name = "ToolStripStatuslblIdentity"
-        Me.ToolStripStatuslblIdentity.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.ToolStripStatuslblIdentity.Size = New System.Drawing.Size(275, 17)
-        Me.ToolStripStatuslblIdentity.Text = "Status: unknown.  Please wait..."
-        Me.ToolStripStatuslblIdentity.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
-        Me.ToolStripStatuslblIdentity.TextImageRelation = System.Windows.Forms.TextImageRelation.Overlay
+        Me.ToolStripStatuslblStatus.AutoSize = False
+        Me.ToolStripStatuslblStatus.BackgroundImageLayout = System.Windows.Forms.ImageLayout.None
+        Me.ToolStripStatuslblStatus.Name = "ToolStripStatuslblStatus"
+        Me.ToolStripStatuslblStatus.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.ToolStripStatuslblStatus.Size = New System.Drawing.Size(275, 17)
+        Me.ToolStripStatuslblStatus.Text = "Status: unknown.  Please wait..."
+        Me.ToolStripStatuslblStatus.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.ToolStripStatuslblStatus.TextImageRelation = System.Windows.Forms.TextImageRelation.Overlay
         '
         'ToolStripStatusLabel4
         '
@@ -603,10 +603,10 @@ Partial Class InstAllForm
     Friend WithEvents btnClearErrLog As System.Windows.Forms.Button
     Friend WithEvents frameComPlus As System.Windows.Forms.GroupBox
     Friend WithEvents frameMbx As System.Windows.Forms.GroupBox
-    Friend WithEvents ToolStripStatuslblPassword As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ToolStripStatuslblWebSite As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents txtPriority As System.Windows.Forms.MaskedTextBox
     Friend WithEvents btnInstall As System.Windows.Forms.Button
-    Friend WithEvents ToolStripStatuslblIdentity As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ToolStripStatuslblStatus As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents lblCOMPLUSStatus As System.Windows.Forms.Label
     Friend WithEvents ToolStripStatusLabel4 As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents frameStores As System.Windows.Forms.GroupBox

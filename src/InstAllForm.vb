@@ -778,8 +778,8 @@ L0:
         HandleTag("3")
     End Sub
 
-    Private Sub ToolStripStatuslblPassword_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripStatuslblPassword.Click
-        Process.Start("IEXPLORE.EXE", ToolStripStatuslblPassword.Tag.ToString)
+    Private Sub ToolStripStatuslblWebSite_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripStatuslblWebSite.Click
+        Process.Start("IEXPLORE.EXE", ToolStripStatuslblWebSite.Tag.ToString)
     End Sub
 
     ''' <summary>
@@ -859,13 +859,13 @@ L0:
         txtPriority.Refresh()
         txtClusterName.Enabled = False
         txtClusterName.Refresh()
-        ToolStripStatusLabel4.BackColor = ToolStripStatuslblPassword.BackColor
-        ToolStripStatuslblIdentity.Text = "Status: unknown.  Please wait..."
+        ToolStripStatusLabel4.BackColor = ToolStripStatuslblWebSite.BackColor
+        ToolStripStatuslblStatus.Text = "Status: unknown.  Please wait..."
         StatusStrip1.Refresh()
     End Sub
 
     Sub EndAction()
-        If ToolStripStatusLabel4.BackColor = ToolStripStatuslblPassword.BackColor Then AppStatus()
+        If ToolStripStatusLabel4.BackColor = ToolStripStatuslblWebSite.BackColor Then AppStatus()
         frameComPlus.Enabled = True
         frameStores.Enabled = True
         frameMbx.Enabled = True
@@ -893,10 +893,10 @@ L0:
 
     Sub AppStatus()
         If btnInstall.Text = "Install" Then
-            ToolStripStatuslblIdentity.Text = "Status: stopped. Reason: COM+ object is not installed."
+            ToolStripStatuslblStatus.Text = "Status: stopped. Reason: COM+ object is not installed."
             ToolStripStatusLabel4.BackColor = Color.Red
         Else
-            ToolStripStatuslblIdentity.Text = "Status: started"
+            ToolStripStatuslblStatus.Text = "Status: started"
             ToolStripStatusLabel4.BackColor = Color.Green
         End If
         StatusStrip1.Refresh()

@@ -8,7 +8,7 @@ Public Class ComPlusTests
                 app.Click(f.btnInstall)
                 Assert.Equal("INSTALLED", app.UI(Function() f.lblCOMPLUSStatus.Text))
                 Assert.Equal("Uninstall", app.UI(Function() f.btnInstall.Text))
-                Assert.Equal("Status: started", app.UI(Function() f.ToolStripStatuslblIdentity.Text))
+                Assert.Equal("Status: started", app.UI(Function() f.ToolStripStatuslblStatus.Text))
                 Assert.True(app.UI(Function() f.ListView1.CheckBoxes AndAlso f.ListView2.CheckBoxes))
                 Assert.Equal(".\localsystem", data.App().Value("ServiceRunAs"))
                 Dim components As COMAdmin.COMAdminCatalogCollection = New COMAdmin.COMAdminCatalogClass().GetCollection("Components")
@@ -50,7 +50,7 @@ Public Class ComPlusTests
                 Assert.Null(data.App())
                 Assert.Equal("NOT INSTALLED", app.UI(Function() f.lblCOMPLUSStatus.Text))
                 Assert.Equal("Install", app.UI(Function() f.btnInstall.Text))
-                Assert.StartsWith("Status: stopped", app.UI(Function() f.ToolStripStatuslblIdentity.Text))
+                Assert.StartsWith("Status: stopped", app.UI(Function() f.ToolStripStatuslblStatus.Text))
                 Assert.False(app.UI(Function() f.ListView1.CheckBoxes))
             End Using
         End Using

@@ -15,7 +15,7 @@ Public Class StartTests
                 Assert.Equal(2, app.Rows(f.ListView1).Length)
                 Assert.Equal(6, app.Rows(f.ListView2).Length)
                 Assert.Equal("INSTALLED", app.UI(Function() f.lblCOMPLUSStatus.Text))
-                Assert.Equal("Status: started", app.UI(Function() f.ToolStripStatuslblIdentity.Text))
+                Assert.Equal("Status: started", app.UI(Function() f.ToolStripStatuslblStatus.Text))
             End Using
         End Using
     End Sub
@@ -31,7 +31,7 @@ Public Class StartTests
                 Assert.False(app.UI(Function() f.RadioButtonSystemAccount.Checked))
                 Assert.True(app.UI(Function() f.RadioButtonInteractiveUser.Checked))
                 Assert.Equal("NOT INSTALLED", app.UI(Function() f.lblCOMPLUSStatus.Text))
-                Assert.StartsWith("Status: stopped", app.UI(Function() f.ToolStripStatuslblIdentity.Text))
+                Assert.StartsWith("Status: stopped", app.UI(Function() f.ToolStripStatuslblStatus.Text))
             End Using
         End Using
     End Sub
@@ -83,7 +83,7 @@ Public Class StartTests
             Environment.SetEnvironmentVariable("PATH", data.Root & ":" & sPath)
             Try
                 Using app As New Running()
-                    app.UI(Sub() app.Form.ToolStripStatuslblPassword.PerformClick())
+                    app.UI(Sub() app.Form.ToolStripStatuslblWebSite.PerformClick())
                     Assert.Equal("http://www.garnovo.com", Running.WaitFor(Function() If(File.Exists(browser & ".out"), File.ReadAllText(browser & ".out").Trim(), Nothing)))
                 End Using
             Finally
